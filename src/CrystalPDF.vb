@@ -73,9 +73,9 @@ Public Class dbCSV
 
                 ' A line starting with "þ" switches the target table. The rest of the line is the
                 ' table name.
-                If s.Substring(0, 1) = "þ" Then
+                If Left(s, 1) = "þ" Then
                     tName = s.Substring(1)
-                Else
+                ElseIf s <> "" Then
                     sArray = s.Split("ÿ"c)
                     ' A marker line must come before any data row, or tName has no table to name.
                     ' Fields fill the schema's columns by position.

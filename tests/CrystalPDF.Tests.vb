@@ -32,7 +32,7 @@ Public Class CrystalPDFTests
 
     <Fact>
     Public Sub GetDataSetSwitchesTablesAndTypesFieldsByPosition()
-        Dim ds = dbCSV.getDataSet(Write("þA", "Annÿ42", "þB", "2026ÿ1000.50", "þA", "Bobÿ7"), sDir)
+        Dim ds = dbCSV.getDataSet(Write("þA", "Annÿ42", "", "þB", "2026ÿ1000.50", "þA", "Bobÿ7"), sDir)
         Assert.Equal(2, ds.Tables("A").Rows.Count)
         Assert.Equal(Of Object)(7, ds.Tables("A").Rows(1)("Age"))
         Assert.Equal(Of Object)(1000.5D, ds.Tables("B").Rows(0)("Amount"))
